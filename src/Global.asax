@@ -1,0 +1,1 @@
+<%@ Application Inherits="iWebOffice.ocx.vb.net.Global" Language="vb" %>
