@@ -64,7 +64,7 @@ Public Class SignatureAddFrm : Inherits System.Web.UI.Page
             mPassWord = PassWord.Value
 
             mMarkName = MarkName.Value
-            ReDim mMarkBody(MarkFile.PostedFile.ContentLength)
+            ReDim mMarkBody(MarkFile.PostedFile.ContentLength - 1)
             MarkFile.PostedFile.InputStream.Read(mMarkBody, 0, MarkFile.PostedFile.ContentLength)
 
             mMarkSize = MarkFile.PostedFile.ContentLength

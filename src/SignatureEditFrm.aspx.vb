@@ -102,7 +102,7 @@ Public Class SignatureEditFrm : Inherits System.Web.UI.Page
         UserNameV = UserName.Value
         PassWordV = PassWord.Value
         MarkNameV = MarkName.Value
-        ReDim MarkBodyV(MarkFile.PostedFile.ContentLength)
+        ReDim MarkBodyV(MarkFile.PostedFile.ContentLength - 1)
         MarkFile.PostedFile.InputStream.Read(MarkBodyV, 0, MarkFile.PostedFile.ContentLength)
 
         MarkSizeV = MarkFile.PostedFile.ContentLength

@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" Inherits="iWebOffice.ocx.vb.net.BookMarkDel" %>

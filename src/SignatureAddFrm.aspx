@@ -1,0 +1,16 @@
+<%@ Page Language="vb" AutoEventWireup="false" Inherits="iWebOffice.ocx.vb.net.SignatureAddFrm" %>
+<html>
+<head>
+<meta http-equiv="Content-Type" content="text/html; charset=utf-8">
+<title>增加签章</title>
+</head>
+<body>
+<form method="post" enctype="multipart/form-data" runat="server">
+用户名：<input type="text" id="UserName" runat="server"><br>
+密码：<input type="text" id="PassWord" runat="server"><br>
+签章名称：<input type="text" id="MarkName" runat="server"><br>
+签章文件：<input type="file" id="MarkFile" runat="server"><br>
+<input type="submit" value="保存">
+</form>
+</body>
+</html>
