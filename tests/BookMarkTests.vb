@@ -1,9 +1,14 @@
 Public Class BookMarkTests
+    Private Shared Function AddBookMark(name As String, Optional text As String = "") As String
+        Browser.Sql("insert into BookMarks (BookMarkName,BookMarkDesc,BookMarkText) values (@p0,'',@p1)", name, text)
+        Return Browser.Sql("select BookMarkID from BookMarks where BookMarkName=@p0", name)
+    End Function
+
     <Fact>
     Public Sub ListShowsBookmarksNewestFirstWithTheirActions()
         Dim older = Browser.Unique("旧"), newer = Browser.Unique("新")
-        Browser.Sql("insert into BookMarks (BookMarkName,BookMarkDesc,BookMarkText) values (@p0,'说明','正文'),(@p1,'说明','正文')", older, newer)
-        Dim id = Browser.Sql("select BookMarkID from BookMarks where BookMarkName=@p0", newer)
+        AddBookMark(older)
+        Dim id = AddBookMark(newer)
         Dim page = New Browser().GetPage("BookMarkList.aspx")
         Assert.InRange(page.IndexOf(newer), 0, page.IndexOf(older))
         Assert.Contains("location.href='BookMarkEdit.aspx?BookMarkID=" & id & "'", page)
@@ -26,8 +31,7 @@ Public Class BookMarkTests
     <Fact>
     Public Sub EditShowsAndSavesTheBookmark()
         Dim user As New Browser, name = Browser.Unique("原名"), renamed = Browser.Unique("新名")
-        Browser.Sql("insert into BookMarks (BookMarkName,BookMarkDesc,BookMarkText) values (@p0,'原说明','原正文')", name)
-        Dim id = Browser.Sql("select BookMarkID from BookMarks where BookMarkName=@p0", name)
+        Dim id = AddBookMark(name, "原正文")
         Dim page = user.GetPage("BookMarkEdit.aspx?BookMarkID=" & id)
         Assert.Contains("value=""" & name & """", page)
         Assert.Contains("value=""原正文""", page)
@@ -39,8 +43,8 @@ Public Class BookMarkTests
     <Fact>
     Public Sub EditRefusesAnotherBookmarksNameAndAnUnknownID()
         Dim user As New Browser, taken = Browser.Unique("已有"), name = Browser.Unique("本身")
-        Browser.Sql("insert into BookMarks (BookMarkName,BookMarkDesc,BookMarkText) values (@p0,'',''),(@p1,'','')", taken, name)
-        Dim id = Browser.Sql("select BookMarkID from BookMarks where BookMarkName=@p0", name)
+        AddBookMark(taken)
+        Dim id = AddBookMark(name)
         Dim page = user.GetPage("BookMarkEdit.aspx?BookMarkID=" & id)
         Dim response = user.PostBack("BookMarkEdit.aspx", page, {{"BookMarkID", id}, {"BookMarkName", taken}, {"BookMarkDesc", ""}, {"BookMarkText", ""}})
         Assert.Contains("保存失败，数据库中已存在相同的标签", response.Content.ReadAsStringAsync().Result)
@@ -50,9 +54,7 @@ Public Class BookMarkTests
 
     <Fact>
     Public Sub DeleteRemovesTheBookmark()
-        Dim name = Browser.Unique("删")
-        Browser.Sql("insert into BookMarks (BookMarkName,BookMarkDesc,BookMarkText) values (@p0,'','')", name)
-        Dim id = Browser.Sql("select BookMarkID from BookMarks where BookMarkName=@p0", name)
+        Dim id = AddBookMark(Browser.Unique("删"))
         Assert.EndsWith("/BookMarkList.aspx", Browser.Location(New Browser().Fetch("BookMarkDel.aspx?BookMarkID=" & id)))
         Assert.Equal("0", Browser.Sql("select count(*) from BookMarks where BookMarkID=@p0", id))
     End Sub
