@@ -26,7 +26,7 @@ CREATE TABLE Signature (
     UserName varchar(16),
     PassWord varchar(32),
     MarkName varchar(64),
-    MarkType varchar(4),
+    MarkType varchar(8),
     MarkBody image,
     MarkSize int,
     MarkDate datetime

@@ -101,7 +101,7 @@ Public Class SignatureAddFrm : Inherits System.Web.UI.Page
                 SqlCmd.Parameters("@MarkBody").Value = mMarkBody
                 SqlCmd.Parameters.Add(New SqlParameter("@MarkSize", SqlDbType.Int))
                 SqlCmd.Parameters("@MarkSize").Value = mMarkSize
-                SqlCmd.Parameters.Add(New SqlParameter("@MarkType", SqlDbType.VarChar, 4))
+                SqlCmd.Parameters.Add(New SqlParameter("@MarkType", SqlDbType.VarChar, 8))
                 SqlCmd.Parameters("@MarkType").Value = mMarkType
                 SqlCmd.Parameters.Add(New SqlParameter("@MarkDate", SqlDbType.DateTime))
                 SqlCmd.Parameters("@MarkDate").Value = mMarkDate

@@ -8,7 +8,7 @@
 <form method="post" enctype="multipart/form-data" runat="server">
 <input type="hidden" id="SignatureID" runat="server">
 用户名：<input type="text" id="UserName" runat="server"><br>
-密码：<input type="text" id="PassWord" runat="server"><br>
+密码：<input type="password" id="PassWord" runat="server"><br>
 签章名称：<input type="text" id="MarkName" runat="server"><br>
 签章文件：<input type="file" id="MarkFile" runat="server"><br>
 <input type="submit" id="Submit1" value="保存" runat="server">

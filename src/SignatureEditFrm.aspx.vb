@@ -125,11 +125,11 @@ Public Class SignatureEditFrm : Inherits System.Web.UI.Page
         If mReturn Then
             StrSql = "update Signature " _
                     + "set UserName=@UserName," _
-                    + "PassWord=@PassWord," _
+                    + IIf(PassWordV = "", "", "PassWord=@PassWord,") _
                     + "MarkName=@MarkName," _
-                    + "MarkType=@MarkType," _
+                    + IIf(MarkSizeV > 0, "MarkType=@MarkType," _
                     + "MarkBody=@MarkBody," _
-                    + "MarkSize=@MarkSize," _
+                    + "MarkSize=@MarkSize,", "") _
                     + "MarkDate=@MarkDate " _
                     + " WHERE SignatureID=@SignatureID"
 
@@ -145,7 +145,7 @@ Public Class SignatureEditFrm : Inherits System.Web.UI.Page
             SqlCmd.Parameters("@MarkBody").Value = MarkBodyV
             SqlCmd.Parameters.Add(New SqlParameter("@MarkSize", SqlDbType.Int))
             SqlCmd.Parameters("@MarkSize").Value = MarkSizeV
-            SqlCmd.Parameters.Add(New SqlParameter("@MarkType", SqlDbType.VarChar, 4))
+            SqlCmd.Parameters.Add(New SqlParameter("@MarkType", SqlDbType.VarChar, 8))
             SqlCmd.Parameters("@MarkType").Value = MarkTypeV
             SqlCmd.Parameters.Add(New SqlParameter("@MarkDate", SqlDbType.DateTime))
             SqlCmd.Parameters("@MarkDate").Value = MarkDateV

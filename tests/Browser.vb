@@ -24,6 +24,7 @@ Public Class Browser
     End Function
 
     ' Posts a page back as its form would: its hidden state, the fields, and a file when one is given
+    ' (an empty one as a form with no file chosen sends it)
     Public Function PostBack(path As String, page As String, fields As String(,), Optional file As Byte() = Nothing) As HttpResponseMessage
         Dim all As New List(Of KeyValuePair(Of String, String))
         For Each hidden As Match In Regex.Matches(page, "name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
@@ -37,7 +38,9 @@ Public Class Browser
         For Each field In all
             form.Add(New StringContent(field.Value), field.Key)
         Next
-        form.Add(New ByteArrayContent(file), "MarkFile", "mark.gif")
+        Dim part As New ByteArrayContent(file)
+        part.Headers.Add("Content-Disposition", "form-data; name=""MarkFile""; filename=""" & If(file.Length = 0, "", "mark.gif") & """")
+        form.Add(part)
         Return Client.PostAsync(path, form).Result
     End Function
 

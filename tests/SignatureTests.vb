@@ -38,10 +38,16 @@ Public Class SignatureTests
         Dim user As New Browser, id = AddSignature(Browser.Unique("原章")), renamed = Browser.Unique("改章")
         Dim page = user.GetPage("SignatureEditFrm.aspx?SignatureID=" & id)
         Assert.Contains("value=""张三""", page)
+        Assert.DoesNotContain("value=""pw""", page)
         Dim fields = {{"SignatureID", id}, {"UserName", "赵六"}, {"PassWord", "新密码"}, {"MarkName", renamed}, {"Submit1", "保存"}}
         Assert.EndsWith("/SignatureList.aspx", Browser.Location(user.PostBack("SignatureEditFrm.aspx", page, fields, Gif)))
         Assert.Equal("赵六|" & renamed & "|" & Gif.Length & "|" & Convert.ToHexString(Gif), Browser.Sql(
             "select UserName||'|'||MarkName||'|'||MarkSize||'|'||hex(MarkBody) from Signature where SignatureID=@p0", id))
+        ' Saved again with no new file and the password left empty: the mark and the password stay
+        fields = {{"SignatureID", id}, {"UserName", "赵六"}, {"PassWord", ""}, {"MarkName", renamed & "再改"}, {"Submit1", "保存"}}
+        Assert.EndsWith("/SignatureList.aspx", Browser.Location(user.PostBack("SignatureEditFrm.aspx", user.GetPage("SignatureEditFrm.aspx?SignatureID=" & id), fields, {})))
+        Assert.Equal("新密码|" & renamed & "再改|.gif|" & Gif.Length & "|" & Convert.ToHexString(Gif), Browser.Sql(
+            "select PassWord||'|'||MarkName||'|'||MarkType||'|'||MarkSize||'|'||hex(MarkBody) from Signature where SignatureID=@p0", id))
     End Sub
 
     <Fact>
