@@ -75,7 +75,7 @@ Public Class TemplateEdit
             mFileType = mRd("FileType").ToString
             mDescript = mRd("Descript").ToString
         Else
-            mRecordID = Now().ToString("yyyyMMddhhmmss")
+            mRecordID = Now().ToString("yyyyMMddHHmmss")
             mFileName = ""
             mFileType = mFileType
             mDescript = ""

@@ -35,8 +35,8 @@ Public Class TemplateList
 			mStr = mStr & "<td class=TDStyle>" & Server.HtmlEncode(mRd("FileType").ToString) & "&nbsp</td>"
 			mStr = mStr & "<td class=TDStyle>" & Server.HtmlEncode(mRd("Descript").ToString) & "&nbsp</td>"
 			mStr = mStr & "<td class=TDStyle width=148 nowrap>"
-			mStr = mStr & "<input type=button onclick=javascript:location.href=" & "'TemplateEdit.aspx?RecordID=" & mRd("RecordID").ToString & "&FileType=" & mRd("FileType").ToString & "' name='Edit' value=' 修 改 '>"
-			mStr = mStr & "<input type=button onclick=javascript:ConfirmDel('TemplateDel.aspx?" & "RecordID=" & mRd("RecordID").ToString & "') name='Del' value=' 删 除 '>"
+			mStr = mStr & "<input type=button onclick=javascript:location.href=" & "'TemplateEdit.aspx?RecordID=" & Server.UrlEncode(mRd("RecordID").ToString) & "&FileType=" & Server.UrlEncode(mRd("FileType").ToString) & "' name='Edit' value=' 修 改 '>"
+			mStr = mStr & "<input type=button onclick=javascript:ConfirmDel('TemplateDel.aspx?" & "RecordID=" & Server.UrlEncode(mRd("RecordID").ToString) & "') name='Del' value=' 删 除 '>"
 			mStr = mStr & "</td>"
 			mStr = mStr & "</tr>" & vbCrLf
 		Loop

@@ -9,11 +9,12 @@ Public Class TemplateTests
 
     <Fact>
     Public Sub ListShowsTemplatesNewestFirstWithTheirActions()
-        Dim older = AddTemplate("旧模版"), newer = AddTemplate("新模版", ".xls")
+        Dim older = AddTemplate("旧模版"), newer = AddTemplate("新模版", ".xls"), spaced = AddTemplate("空格", ".a b")
         Dim page = New Browser().GetPage("Template/TemplateList.aspx")
         Assert.InRange(page.IndexOf(newer), 0, page.IndexOf(older))
         Assert.Contains("location.href='TemplateEdit.aspx?RecordID=" & newer & "&FileType=.xls'", page)
         Assert.Contains("ConfirmDel('TemplateDel.aspx?RecordID=" & newer & "')", page)
+        Assert.Contains("location.href='TemplateEdit.aspx?RecordID=" & spaced & "&FileType=.a+b'", page)
         Assert.Contains("function ConfirmDel(url)", page)
     End Sub
 
@@ -27,6 +28,8 @@ Public Class TemplateTests
         Assert.Matches("codebase=""" & site & "\w+\.ocx", page)
         Assert.Contains("<param name=""ServerUrl"" value=""" & site & "OfficeServer.aspx"">", page)
         Assert.Contains("<param name=""RecordID"" value=""" & recordID & """>", page)
+        Dim quoted = New Browser().GetPage("Template/TemplateEdit.aspx?RecordID=" & AddTemplate("引号", ".d""c"))
+        Assert.Contains("<param name=""FileType"" value="".d&quot;c"">", quoted)
     End Sub
 
     <Fact>
