@@ -21,7 +21,7 @@ Public Class BookMarkAdd
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim connsql As String
-        Dim sqlQuetry As System.Data.SqlClient.SqlCommand
+        Dim sqlQuery As System.Data.SqlClient.SqlCommand
         Dim rs0 As System.Data.SqlClient.SqlDataReader
         Dim action As Object
         action = False
@@ -39,9 +39,9 @@ Public Class BookMarkAdd
             '存到数据库中
             Dim sqlStr As Object
             sqlStr = "select BookMarkName from BookMarks where BookMarkName=@BookMarkName"
-            sqlQuetry = New System.Data.SqlClient.SqlCommand(sqlStr, DBAobj.Connection)
-            sqlQuetry.Parameters.Add("@BookMarkName", SqlDbType.NVarChar).Value = BookMarkNametmp
-            rs0 = sqlQuetry.ExecuteReader()
+            sqlQuery = New System.Data.SqlClient.SqlCommand(sqlStr, DBAobj.Connection)
+            sqlQuery.Parameters.Add("@BookMarkName", SqlDbType.NVarChar).Value = BookMarkNametmp
+            rs0 = sqlQuery.ExecuteReader()
             If rs0.Read() Then '数据库中存在
                 rs0.Close()
                 Label1.Text = "保存失败，数据库中已存在相同的标签"

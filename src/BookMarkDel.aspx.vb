@@ -23,11 +23,11 @@ Public Class BookMarkDel
         bookmarktmp = Request("BookMarkID").ToString()
         '进行删除操作
         Dim sqlStr As Object
-        Dim sqlQuetry As System.Data.SqlClient.SqlCommand
+        Dim sqlQuery As System.Data.SqlClient.SqlCommand
         sqlStr = "Delete from BookMarks where BookMarkID = @BookMarkID"
-        sqlQuetry = New System.Data.SqlClient.SqlCommand(sqlStr, DBAobj.Connection)
-        sqlQuetry.Parameters.Add("@BookMarkID", SqlDbType.Int).Value = bookmarktmp
-        sqlQuetry.ExecuteNonQuery()
+        sqlQuery = New System.Data.SqlClient.SqlCommand(sqlStr, DBAobj.Connection)
+        sqlQuery.Parameters.Add("@BookMarkID", SqlDbType.Int).Value = bookmarktmp
+        sqlQuery.ExecuteNonQuery()
         Response.Redirect("BookMarkList.aspx")
     End Sub
 

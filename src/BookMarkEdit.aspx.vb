@@ -27,7 +27,7 @@ Public Class BookMarkEdit
         '将数据库中的配置信息读取
         DBAobj = Session("DBDemo")
         Dim connsql As String
-        Dim sqlQuetry As System.Data.SqlClient.SqlCommand
+        Dim sqlQuery As System.Data.SqlClient.SqlCommand
         Dim rs0 As System.Data.SqlClient.SqlDataReader
         Dim action As Object
         action = False
@@ -46,10 +46,10 @@ Public Class BookMarkEdit
             BookMarkTexttmp = Me.BookMarkText.Value.ToString
             '存到数据库中
             sqlStr = "select BookMarkName from BookMarks where BookMarkID <> @BookMarkID and BookMarkName=@BookMarkName"
-            sqlQuetry = New System.Data.SqlClient.SqlCommand(sqlStr, DBAobj.Connection)
-            sqlQuetry.Parameters.Add("@BookMarkID", SqlDbType.Int).Value = BookMarkIDtmp
-            sqlQuetry.Parameters.Add("@BookMarkName", SqlDbType.NVarChar).Value = BookMarkNametmp
-            rs0 = sqlQuetry.ExecuteReader()
+            sqlQuery = New System.Data.SqlClient.SqlCommand(sqlStr, DBAobj.Connection)
+            sqlQuery.Parameters.Add("@BookMarkID", SqlDbType.Int).Value = BookMarkIDtmp
+            sqlQuery.Parameters.Add("@BookMarkName", SqlDbType.NVarChar).Value = BookMarkNametmp
+            rs0 = sqlQuery.ExecuteReader()
             If rs0.Read() Then '数据库中存在（添加则存在，修改时存在不是ID相同的项为存在）
                 rs0.Close()
                 Label1.Text = "保存失败，数据库中已存在相同的标签"
@@ -73,9 +73,9 @@ Public Class BookMarkEdit
             Dim bookmarktmp As Object
             bookmarktmp = CType(Me.BookMarkID, System.Web.UI.HtmlControls.HtmlInputControl).Value.ToString()
             sqlStr = "select * from BookMarks where BookMarkID = @BookMarkID"
-            sqlQuetry = New System.Data.SqlClient.SqlCommand(sqlStr, DBAobj.Connection)
-            sqlQuetry.Parameters.Add("@BookMarkID", SqlDbType.Int).Value = bookmarktmp
-            rs0 = sqlQuetry.ExecuteReader()
+            sqlQuery = New System.Data.SqlClient.SqlCommand(sqlStr, DBAobj.Connection)
+            sqlQuery.Parameters.Add("@BookMarkID", SqlDbType.Int).Value = bookmarktmp
+            rs0 = sqlQuery.ExecuteReader()
             If rs0.Read() Then
                 Me.BookMarkName.Value = rs0("BookMarkName").ToString()
                 Me.BookMarkDesc.Value = rs0("BookMarkDesc").ToString()
