@@ -20,7 +20,6 @@ Public Class BookMarkAdd
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim connsql As String
         Dim sqlQuery As System.Data.SqlClient.SqlCommand
         Dim rs0 As System.Data.SqlClient.SqlDataReader
         Dim action As Object

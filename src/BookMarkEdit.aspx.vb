@@ -26,21 +26,19 @@ Public Class BookMarkEdit
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '将数据库中的配置信息读取
         DBAobj = Session("DBDemo")
-        Dim connsql As String
         Dim sqlQuery As System.Data.SqlClient.SqlCommand
         Dim rs0 As System.Data.SqlClient.SqlDataReader
         Dim action As Object
         action = False
 
         '从数据库中读取字段信息
-        DBAobj = Session("DBDemo")
         Dim sqlStr As Object
         If IsPostBack Then '进行保存操作
             Dim BookMarkIDtmp As Object
             Dim BookMarkNametmp As Object
             Dim BookMarkDesctmp As Object
             Dim BookMarkTexttmp As Object
-            BookMarkIDtmp = CType(Me.BookMarkID, System.Web.UI.HtmlControls.HtmlInputControl).Value.ToString()
+            BookMarkIDtmp = Me.BookMarkID.Value.ToString()
             BookMarkNametmp = Me.BookMarkName.Value.ToString
             BookMarkDesctmp = Me.BookMarkDesc.Value.ToString
             BookMarkTexttmp = Me.BookMarkText.Value.ToString
@@ -69,9 +67,9 @@ Public Class BookMarkEdit
                 Response.Redirect("BookMarkList.aspx")
             End If
         Else '初始化数据
-            CType(Me.BookMarkID, System.Web.UI.HtmlControls.HtmlInputControl).Value = Request("BookMarkID").ToString()
+            Me.BookMarkID.Value = Request("BookMarkID").ToString()
             Dim bookmarktmp As Object
-            bookmarktmp = CType(Me.BookMarkID, System.Web.UI.HtmlControls.HtmlInputControl).Value.ToString()
+            bookmarktmp = Me.BookMarkID.Value.ToString()
             sqlStr = "select * from BookMarks where BookMarkID = @BookMarkID"
             sqlQuery = New System.Data.SqlClient.SqlCommand(sqlStr, DBAobj.Connection)
             sqlQuery.Parameters.Add("@BookMarkID", SqlDbType.Int).Value = bookmarktmp

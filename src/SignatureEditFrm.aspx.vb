@@ -95,10 +95,6 @@ Public Class SignatureEditFrm : Inherits System.Web.UI.Page
         Dim StrSql As String
         Dim mReturn = False
 
-        Dim StrTemp As String
-
-        StrTemp = ""
-
         UserNameV = UserName.Value
         PassWordV = PassWord.Value
         MarkNameV = MarkName.Value
@@ -109,8 +105,8 @@ Public Class SignatureEditFrm : Inherits System.Web.UI.Page
         MarkTypeV = ExtName(MarkFile.PostedFile.FileName)
         MarkDateV = System.DateTime.Now
 
-        StrTemp = "select MarkName from Signature where SignatureID<>@SignatureID and MarkName=@MarkName"
-        SqlCmd = New SqlCommand(StrTemp, DBAobj.Connection)
+        StrSql = "select MarkName from Signature where SignatureID<>@SignatureID and MarkName=@MarkName"
+        SqlCmd = New SqlCommand(StrSql, DBAobj.Connection)
         SqlCmd.Parameters.AddWithValue("@SignatureID", mSignatureID)
         SqlCmd.Parameters.AddWithValue("@MarkName", MarkNameV)
         SqlCmdRead = SqlCmd.ExecuteReader
